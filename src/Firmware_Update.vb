@@ -51,7 +51,7 @@ Public Class Firmware_Update
         ' Remembered so the next Open Update File dialog starts in this folder.
         My.Computer.FileSystem.WriteAllText(app_data_files_location + "\firmware_files_location.txt", filedir, False)
         ' The package is unpacked with overwrite into app_data_files_location, where UpdateDisplay
-        ' and UploadToPIC look for the .pdb and .hex files.
+        ' and UpdateFirmware look for the .pdb and .hex files.
         Shell("bin\unzip.exe -o " & Chr(34) & OpenFileDialog2_Firmware.FileName & Chr(34) & " -d " & Chr(34) & app_data_files_location & Chr(34))
 
         If Not (GetSerialPortName() = "COM1" Or GetSerialPortName() = "COM2" Or GetSerialPortName() = "COM3" Or GetSerialPortName() = "COM4" Or GetSerialPortName() = "COM5" Or GetSerialPortName() = "COM6" Or GetSerialPortName() = "COM7" Or GetSerialPortName() = "COM8" Or GetSerialPortName() = "COM9") Then
@@ -85,7 +85,7 @@ Public Class Firmware_Update
             Return
         End Try
 
-        ' UploadToPIC gets only the port name, so this form's port is closed first and given time
+        ' UpdateFirmware gets only the port name, so this form's port is closed first and given time
         ' to be released.
         If _serialPort.IsOpen Then
             _serialPort.Close()
@@ -94,7 +94,7 @@ Public Class Firmware_Update
 
         Thread.Sleep(2000)
 
-        UpdateMicroChip.UploadToPIC(GetSerialPortName(), app_data_files_location, hex_filename)
+        UpdateMicroChip.UpdateFirmware(GetSerialPortName(), app_data_files_location, hex_filename)
 
         MsgBox("Calibrate the touchscreen and power cycle the device.")
 
