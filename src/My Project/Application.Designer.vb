@@ -1,0 +1,10 @@
+Namespace My
+
+    Partial Friend Class MyApplication
+
+        Protected Overrides Sub OnCreateMainForm()
+            Me.MainForm = Global.Stripemaster.Main_Form
+        End Sub
+    End Class
+
+End Namespace
