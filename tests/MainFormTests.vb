@@ -1,7 +1,7 @@
 Public Class MainFormTests
     <Fact>
     Public Sub StartsSimulatedWithoutInstrumentAndOpensEachScreen()
-        Module1.app_data_files_location = IO.Path.Combine(IO.Path.GetTempPath(), "sm-main")
+        FreshProgram()
         Module1.sim = False
         Dim main As New Main_Form()
         main.Show()
@@ -9,7 +9,7 @@ Public Class MainFormTests
             Assert.True(Module1.sim)
             Dim opened As New List(Of String)
             For Each b In {main.Button1, main.Button3}
-                Modal.Answer(Function(f) f IsNot main, Sub(f)
+                Answer(Function(f) f IsNot main, Sub(f)
                                                            opened.Add(f.Name)
                                                            f.Close()
                                                        End Sub)
@@ -22,5 +22,19 @@ Public Class MainFormTests
         Finally
             main.Dispose()
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub StartsOnTheInstrumentAtTheSavedPort()
+        FreshProgram()
+        Using instrument As New InstrumentStandIn()
+            SavePort(InstrumentStandIn.Port)
+            Module1.sim = True
+            Dim main As New Main_Form()
+            main.Show()
+            Assert.False(Module1.sim)
+            main.Dispose()
+            Module1.sim = True
+        End Using
     End Sub
 End Class

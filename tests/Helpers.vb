@@ -1,0 +1,89 @@
+' Test helpers: answering the modal boxes that a test goes through, a fresh program state, and the
+' instrument stand-in (stubs/Instrument) run on a link.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Module Helpers
+    ' A timer on the test's thread, which the modal loop keeps pumping, finds the box and acts on it.
+    Public Sub Answer(isBox As Func(Of Form, Boolean), act As Action(Of Form))
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick,
+            Sub()
+                For Each f As Form In Application.OpenForms
+                    If f.Visible AndAlso isBox(f) Then
+                        timer.Stop()
+                        act(f)
+                        Return
+                    End If
+                Next
+            End Sub
+        timer.Start()
+    End Sub
+
+    ' Clicks the button of that text on the message box that opens next, and gives its text.
+    Public Function Click(buttonText As String) As Func(Of String)
+        Dim text As String = Nothing
+        Answer(Function(f) f.GetType().Name = "MessageBoxForm",
+               Sub(f)
+                   text = CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
+                   f.Controls.OfType(Of Button)().First(Function(b) b.Text = buttonText).PerformClick()
+               End Sub)
+        Return Function() text
+    End Function
+
+    Public Sub Pump(Optional ms As Integer = 200)
+        Dim until = Date.Now.AddMilliseconds(ms)
+        Do
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop While Date.Now < until
+    End Sub
+
+    ' Closes the port and gives the program an empty data folder.
+    Public Function FreshProgram() As String
+        If Module1._serialPort IsNot Nothing Then Module1.closeserialport()
+        Module1.app_data_files_location = IO.Path.Combine(IO.Path.GetTempPath(), "sm-test-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(Module1.app_data_files_location)
+        Return Module1.app_data_files_location
+    End Function
+
+    Public Sub SavePort(port As String)
+        IO.File.WriteAllText(IO.Path.Combine(Module1.app_data_files_location, "serial_port.txt"), port)
+    End Sub
+End Module
+
+Public Class InstrumentStandIn
+    Implements IDisposable
+    Public Const Port As String = "/dev/ttyUSB0"
+    Public ReadOnly Output As New List(Of String)
+    Private ReadOnly process As Process
+
+    Public Sub New(Optional link As String = Port, Optional folder As String = Nothing)
+        Dim exe = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Instrument.exe")
+        process = New Process With {.StartInfo = New ProcessStartInfo("mono", """" & exe & """ " & link) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .WorkingDirectory = If(folder, Module1.app_data_files_location)}}
+        AddHandler process.OutputDataReceived, Sub(s, e)
+                                                   If e.Data IsNot Nothing Then SyncLock Output : Output.Add(e.Data) : End SyncLock
+                                               End Sub
+        process.Start()
+        process.BeginOutputReadLine()
+        WaitFor("instrument on")
+    End Sub
+
+    Public Sub WaitFor(text As String)
+        Dim until = Date.Now.AddSeconds(20)
+        Do Until Lines().Any(Function(l) l.StartsWith(text)) OrElse Date.Now > until
+            Threading.Thread.Sleep(50)
+        Loop
+    End Sub
+
+    Public Function Lines() As String()
+        SyncLock Output
+            Return Output.ToArray()
+        End SyncLock
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        process.Kill()
+        process.WaitForExit()
+    End Sub
+End Class
