@@ -355,6 +355,11 @@ Public Class Diagnostics
                             ' Process the current row's fields. 
                             currentRow = Split(MyReader.ReadLine(), "|")
                             If currentRow(0).Length > 0 Then 'if the first string on the array is not blank
+                                For I = 0 To all_textboxes.Length - 1
+                                    If currentRow(0) = all_textboxes(I).Name Then
+                                        all_textboxes(I).Text = currentRow(1)
+                                    End If
+                                Next
                                 For I = 0 To diagnostics_commands.Length - 1
                                     ' The match uses Contains, so the file's own command text is
                                     ' copied into cell 0.
@@ -362,11 +367,6 @@ Public Class Diagnostics
                                         DataGridView1.Rows(I).Cells(0).Value = currentRow(0)
                                         DataGridView1.Rows(I).Cells(1).Value = currentRow(1)
                                         DataGridView1.Rows(I).Cells(2).Value = currentRow(2)
-                                    End If
-                                Next
-                                For I = 0 To all_textboxes.Length - 1
-                                    If currentRow(0) = all_textboxes(I).Name Then
-                                        all_textboxes(I).Text = currentRow(1)
                                     End If
                                 Next
                             End If

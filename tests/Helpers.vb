@@ -30,6 +30,16 @@ Module Helpers
         Return Function() text
     End Function
 
+    ' Types the file name into the file dialog that opens next and confirms it.
+    Public Sub AnswerFile(dialog As FileDialog, fileName As String)
+        Dim field = Function(name As String) GetType(FileDialog).GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(dialog)
+        Answer(Function(f) f.GetType().Name = "DialogForm",
+               Sub(f)
+                   CType(field("fileNameComboBox"), ComboBox).Text = fileName
+                   CType(field("openSaveButton"), Button).PerformClick()
+               End Sub)
+    End Sub
+
     Public Sub Pump(Optional ms As Integer = 200)
         Dim until = Date.Now.AddMilliseconds(ms)
         Do

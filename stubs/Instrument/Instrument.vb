@@ -56,6 +56,7 @@ Module Instrument
         {"SERN", "100234"}, {"SMFD", "01-15-2024"}, {"SLSD", "06-01-2025"}, {"SCSN", "20417"},
         {"SCVL", "250"}, {"SCXL", "180"}, {"SCAN", "County Road Department"}, {"SLSN", "Service Desk"},
         {"SLSE", "support.example"}, {"MSTD", "480"}, {"MCER", "5"}, {"MQER", "5"}, {"MSRD", "470"}}
+    Private ReadOnly NumberSettings As String() = {"SCVL", "SCXL", "MSTD", "MCER", "MQER", "MSRD"}
     Private settings As Dictionary(Of String, String)
     Private master As Integer
     Private ReadOnly pending As New Queue(Of Byte)
@@ -127,7 +128,8 @@ Module Instrument
             firmwareMode = True
             Reply("FIRM Ready For Display Code", "OK")
         ElseIf settings.ContainsKey(command) Then
-            If value <> "" AndAlso value <> "?" Then settings(command) = value
+            ' A number setting keeps its value when sent anything else.
+            If value <> "" AndAlso value <> "?" AndAlso (IsNumeric(value) OrElse Not NumberSettings.Contains(command)) Then settings(command) = value
             Reply(command & " " & settings(command), "OK")
         Else
             Reply(command & " ?")
