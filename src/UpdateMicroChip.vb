@@ -54,7 +54,7 @@ Module UpdateMicroChip
     'link to PICBOOT.dll
     Public Declare Function SendPacket Lib "bin\PICBOOT.dll" Alias "SendPacket" (ByVal hComPort As Integer, ByRef PacketData As Byte, ByVal NumOfBytes As Short) As Short
     Public Declare Function GetPacket Lib "bin\PICBOOT.dll" Alias "GetPacket" (ByVal hComPort As Integer, ByVal PacketData As Byte, ByVal NumOfBytesLim As Short) As Short
-    Public Declare Function OpenPIC Lib "bin\PICBOOT.dll" Alias "OpenPIC" (ByRef ComPort As String, ByVal BitRate As Integer, ByVal ReadTimeOut As Integer) As Integer
+    Public Declare Function OpenPIC Lib "bin\PICBOOT.dll" Alias "OpenPIC" (ByVal ComPort As String, ByVal BitRate As Integer, ByVal ReadTimeOut As Integer) As Integer
     Public Declare Function ClosePIC Lib "bin\PICBOOT.dll" Alias "ClosePIC" (ByVal hComPort As Integer) As Short
     Public Declare Function SendGetPacket Lib "bin\PICBOOT.dll" Alias "SendGetPacket" (ByVal hComPort As Integer, ByRef PacketData As Byte, ByVal NumOfBytes As Short, ByVal NumOfBytesLim As Short, ByVal NumOfRetrys As Short) As Short
     Public Declare Function ReadPIC Lib "bin\PICBOOT.dll" Alias "ReadPIC" (ByVal hComPort As Integer, ByRef LPpic As PIC, ByRef MemData As Byte) As Short
@@ -426,7 +426,7 @@ Module UpdateMicroChip
                 End If
             Next
             i = 0 'count of hexData
-            addOffsetOld = hData(1).address And ROW_START_MASK  'old page offset ( lowest 16 bit of extended address)
+            addOffsetOld = hData(0).address And ROW_START_MASK  'old page offset ( lowest 16 bit of extended address)
             ' When endPACK is True the block buffer holds nothing to write. It turns False only
             ' when a byte other than 0xFF lands outside the every-4th position, so blank blocks
             ' never reach the progmem file.

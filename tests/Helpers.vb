@@ -4,7 +4,7 @@
 
 Module Helpers
     ' A timer on the test's thread, which the modal loop keeps pumping, finds the box and acts on it.
-    Public Sub Answer(isBox As Func(Of Form, Boolean), act As Action(Of Form))
+    Public Function Answer(isBox As Func(Of Form, Boolean), act As Action(Of Form)) As Timer
         Dim timer As New Timer With {.Interval = 100}
         AddHandler timer.Tick,
             Sub()
@@ -17,26 +17,36 @@ Module Helpers
                 Next
             End Sub
         timer.Start()
-    End Sub
+        Return timer
+    End Function
 
-    ' Clicks the button of that text on the message box that opens next, and gives its text.
+    ' Clicks the button of that text on the message box that opens next; the function returned
+    ' stops waiting and gives the box's text, Nothing when none came.
     Public Function Click(buttonText As String) As Func(Of String)
         Dim text As String = Nothing
-        Answer(Function(f) f.GetType().Name = "MessageBoxForm",
+        Dim timer = Answer(Function(f) f.GetType().Name = "MessageBoxForm",
                Sub(f)
                    text = CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
                    f.Controls.OfType(Of Button)().First(Function(b) b.Text = buttonText).PerformClick()
                End Sub)
-        Return Function() text
+        Return Function()
+                   timer.Stop()
+                   Return text
+               End Function
     End Function
 
-    ' Types the file name into the file dialog that opens next and confirms it.
-    Public Sub AnswerFile(dialog As FileDialog, fileName As String)
+    ' Types the file name into the file dialog that opens next and confirms it; with no name it
+    ' cancels the dialog.
+    Public Sub AnswerFile(dialog As FileDialog, Optional fileName As String = Nothing)
         Dim field = Function(name As String) GetType(FileDialog).GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(dialog)
         Answer(Function(f) f.GetType().Name = "DialogForm",
                Sub(f)
-                   CType(field("fileNameComboBox"), ComboBox).Text = fileName
-                   CType(field("openSaveButton"), Button).PerformClick()
+                   If fileName Is Nothing Then
+                       CType(field("cancelButton"), Button).PerformClick()
+                   Else
+                       CType(field("fileNameComboBox"), ComboBox).Text = fileName
+                       CType(field("openSaveButton"), Button).PerformClick()
+                   End If
                End Sub)
     End Sub
 
@@ -50,7 +60,11 @@ Module Helpers
 
     ' Closes the port and gives the program an empty data folder.
     Public Function FreshProgram() As String
-        If Module1._serialPort IsNot Nothing Then Module1.closeserialport()
+        If Module1._serialPort IsNot Nothing Then
+            Module1.closeserialport()
+            ' UpdateDisplay leaves the port's NewLine at CR.
+            Module1._serialPort.NewLine = vbCrLf
+        End If
         Module1.app_data_files_location = IO.Path.Combine(IO.Path.GetTempPath(), "sm-test-" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(Module1.app_data_files_location)
         Return Module1.app_data_files_location

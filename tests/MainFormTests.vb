@@ -9,10 +9,10 @@ Public Class MainFormTests
             Assert.True(Module1.sim)
             Dim opened As New List(Of String)
             For Each b In {main.Button1, main.Button3}
-                Answer(Function(f) f IsNot main, Sub(f)
-                                                           opened.Add(f.Name)
-                                                           f.Close()
-                                                       End Sub)
+                Answer(Function(f) f.Modal, Sub(f)
+                                                opened.Add(f.Name)
+                                                f.Close()
+                                            End Sub)
                 b.PerformClick()
             Next
             Assert.Equal({"Com_Port_Dialog", "Firmware_Update"}, opened)
