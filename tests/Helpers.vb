@@ -3,6 +3,8 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Module Helpers
+    Private ReadOnly timers As New List(Of Timer)
+
     ' A timer on the test's thread, which the modal loop keeps pumping, finds the box and acts on it.
     Public Function Answer(isBox As Func(Of Form, Boolean), act As Action(Of Form)) As Timer
         Dim timer As New Timer With {.Interval = 100}
@@ -17,6 +19,7 @@ Module Helpers
                 Next
             End Sub
         timer.Start()
+        timers.Add(timer)
         Return timer
     End Function
 
@@ -58,8 +61,11 @@ Module Helpers
         Loop While Date.Now < until
     End Sub
 
-    ' Closes the port and gives the program an empty data folder.
+    ' Stops the answers a failed test left waiting, closes the port and gives the program an empty
+    ' data folder.
     Public Function FreshProgram() As String
+        timers.ForEach(Sub(t) t.Stop())
+        timers.Clear()
         If Module1._serialPort IsNot Nothing Then
             Module1.closeserialport()
             ' UpdateDisplay leaves the port's NewLine at CR.
