@@ -1,8 +1,5 @@
 ' Stand-in for Microsoft.VisualBasic.PowerPacks, which no package registry serves: only the
 ' members that Diagnostics.designer.vb calls. The container draws its line shapes.
-Imports System.Collections.Generic
-Imports System.Windows.Forms
-
 Namespace Microsoft.VisualBasic.PowerPacks
 
     Public MustInherit Class Shape
