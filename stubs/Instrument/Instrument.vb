@@ -141,7 +141,7 @@ Module Instrument
     Private Function Fire() As String
         Dim tx = Val(settings("MSTD")) - BestTxDelay
         Dim rx = Val(settings("MSRD")) - BestRxDelay
-        Dim signal = 1000 * Math.Exp(-(tx * tx + rx * rx) / 12.5)
+        Dim signal = 1000 * Math.Exp(-(tx * tx + rx * rx) / 6.25)
         Dim txBackground = 20 + Noise()
         Dim rxBackground = 15 + Noise()
         Dim calc = signal + Noise()
