@@ -355,18 +355,19 @@ Public Class Diagnostics
                             ' Process the current row's fields. 
                             currentRow = Split(MyReader.ReadLine(), "|")
                             If currentRow(0).Length > 0 Then 'if the first string on the array is not blank
-                                For I = 0 To all_textboxes.Length - 1
-                                    If currentRow(0) = all_textboxes(I).Name Then
-                                        all_textboxes(I).Text = currentRow(1)
-                                    End If
-                                Next
                                 For I = 0 To diagnostics_commands.Length - 1
                                     ' The match uses Contains, so the file's own command text is
-                                    ' copied into cell 0.
-                                    If currentRow(0).Contains(diagnostics_commands(I).command) Then
+                                    ' copied into cell 0. Slots 12 to 14 have no command and match
+                                    ' nothing.
+                                    If diagnostics_commands(I).command <> "" AndAlso currentRow(0).Contains(diagnostics_commands(I).command) Then
                                         DataGridView1.Rows(I).Cells(0).Value = currentRow(0)
                                         DataGridView1.Rows(I).Cells(1).Value = currentRow(1)
                                         DataGridView1.Rows(I).Cells(2).Value = currentRow(2)
+                                    End If
+                                Next
+                                For I = 0 To all_textboxes.Length - 1
+                                    If currentRow(0) = all_textboxes(I).Name Then
+                                        all_textboxes(I).Text = currentRow(1)
                                     End If
                                 Next
                             End If
@@ -376,7 +377,7 @@ Public Class Diagnostics
                     Loop
                 End Using
             Catch Iex As Exception
-
+                MsgBox(Iex.Message)
             End Try
 
         End If
@@ -610,8 +611,8 @@ Public Class Diagnostics
         cancelage = False
         Dim datagridrow As Integer = 0
 
-        ' Only the normal end of the sweep puts standard_timeout back. Every Exit Sub and the jump
-        ' to leave_loop return with long_timeout still set.
+        ' The normal end of the sweep and a cancel put standard_timeout back. The other Exit Subs
+        ' and the jump to leave_loop return with long_timeout still set.
         _serialPort.ReadTimeout = long_timeout ' change read error limit
         ' A period of 0 only stamps delay_time, so the first warm-up flash fires at once and later
         ' waits count from here.
@@ -624,6 +625,7 @@ Public Class Diagnostics
                 e.Cancel = True
                 EnableObject(Button6)
                 DisableObject(Button5)
+                _serialPort.ReadTimeout = standard_timeout
                 Exit Sub
             Else
                 _serialPort.WriteLine("DFIR")
@@ -686,6 +688,7 @@ Public Class Diagnostics
                     If BackgroundWorker1.CancellationPending Then
                         e.Cancel = True
                         EnableObject(Button6)
+                        _serialPort.ReadTimeout = standard_timeout
                         Exit Sub
                     Else
                         _serialPort.WriteLine("DFIR")
@@ -741,42 +744,45 @@ Public Class Diagnostics
                 ' shove in the average values into the table
                 AddDataGridRow(DataGridView2)
                 ' AddDataGridRow uses Invoke, not BeginInvoke, so the row exists before its index
-                ' is taken from Rows.Count.
-                datagridrow = DataGridView2.Rows.Count - 1
-                DataGridView2.Rows(datagridrow).Cells(0).Value = datagridrow
-                DataGridView2.Rows(datagridrow).Cells(1).Value = cur_tx_delay
-                DataGridView2.Rows(datagridrow).Cells(2).Value = cur_rx_delay
-                For x = 0 To 5
-                    ' Field x goes to the mean column 2x+3 and the deviation column 2x+4. Field 0
-                    ' fills 3 and 4, and field 5 fills 13 and 14. Column 15 is left for signal to
-                    ' noise.
-                    DataGridView2.Rows(datagridrow).Cells(2 * x + 3).Value = final_vals(x)
-                    DataGridView2.Rows(datagridrow).Cells(2 * x + 4).Value = final_vals_success(x)
-                Next
+                ' is taken from Rows.Count. The grid belongs to the UI thread, so the row is filled
+                ' and the best row marked there.
+                Me.Invoke(Sub()
+                    datagridrow = DataGridView2.Rows.Count - 1
+                    DataGridView2.Rows(datagridrow).Cells(0).Value = datagridrow
+                    DataGridView2.Rows(datagridrow).Cells(1).Value = cur_tx_delay
+                    DataGridView2.Rows(datagridrow).Cells(2).Value = cur_rx_delay
+                    For x = 0 To 5
+                        ' Field x goes to the mean column 2x+3 and the deviation column 2x+4. Field 0
+                        ' fills 3 and 4, and field 5 fills 13 and 14. Column 15 is left for signal to
+                        ' noise.
+                        DataGridView2.Rows(datagridrow).Cells(2 * x + 3).Value = final_vals(x)
+                        DataGridView2.Rows(datagridrow).Cells(2 * x + 4).Value = final_vals_success(x)
+                    Next
 
-                'signal to noise'
-                If DataGridView2.Rows(datagridrow).Cells(4).Value = 0 Then
-                    DataGridView2.Rows(datagridrow).Cells(15).Value = 9999
-                Else
-                    DataGridView2.Rows(datagridrow).Cells(15).Value = DataGridView2.Rows(datagridrow).Cells(3).Value / DataGridView2.Rows(datagridrow).Cells(4).Value
-                End If
-                max_value_calc = 0
-                ' The best row is found again from scratch after every new row, so the highlight
-                ' follows the running best. The test is strictly greater, so ties keep the
-                ' earliest row. If no ratio is above 0, max_value_row stays 0.
-                For x As Integer = 0 To datagridrow
-                    If DataGridView2.Rows(x).Cells(15).Value > max_value_calc Then
-                        max_value_calc = DataGridView2.Rows(x).Cells(15).Value
-                        max_value_row = x
-                    End If
-                Next
-                For x As Integer = 0 To datagridrow
-                    If x = max_value_row Then
-                        DataGridView2.Rows(x).DefaultCellStyle.BackColor = System.Drawing.Color.LightSkyBlue
+                    'signal to noise'
+                    If DataGridView2.Rows(datagridrow).Cells(4).Value = 0 Then
+                        DataGridView2.Rows(datagridrow).Cells(15).Value = 9999
                     Else
-                        DataGridView2.Rows(x).DefaultCellStyle.BackColor = System.Drawing.Color.White
+                        DataGridView2.Rows(datagridrow).Cells(15).Value = DataGridView2.Rows(datagridrow).Cells(3).Value / DataGridView2.Rows(datagridrow).Cells(4).Value
                     End If
-                Next
+                    max_value_calc = 0
+                    ' The best row is found again from scratch after every new row, so the highlight
+                    ' follows the running best. The test is strictly greater, so ties keep the
+                    ' earliest row. If no ratio is above 0, max_value_row stays 0.
+                    For x As Integer = 0 To datagridrow
+                        If DataGridView2.Rows(x).Cells(15).Value > max_value_calc Then
+                            max_value_calc = DataGridView2.Rows(x).Cells(15).Value
+                            max_value_row = x
+                        End If
+                    Next
+                    For x As Integer = 0 To datagridrow
+                        If x = max_value_row Then
+                            DataGridView2.Rows(x).DefaultCellStyle.BackColor = System.Drawing.Color.LightSkyBlue
+                        Else
+                            DataGridView2.Rows(x).DefaultCellStyle.BackColor = System.Drawing.Color.White
+                        End If
+                    Next
+                End Sub)
 
             Next
         Next
@@ -832,8 +838,9 @@ leave_loop:
 
     Private Sub DataGridView1_CellMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles DataGridView1.CellMouseClick
 
-        ' The battery-type legend shows only while the clicked row's command cell reads MSBT.
-        If DataGridView1.Rows(e.RowIndex).Cells(0).Value = "MSBT" Then
+        ' The battery-type legend shows only while the clicked row's command cell reads MSBT. A
+        ' click on a column header has row index -1 and hides it.
+        If e.RowIndex >= 0 AndAlso DataGridView1.Rows(e.RowIndex).Cells(0).Value = "MSBT" Then
             Label15_BTT.Show()
         Else
             Label15_BTT.Hide()

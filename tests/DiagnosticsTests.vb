@@ -143,8 +143,22 @@ Public Class DiagnosticsTests
     End Sub
 
     <Fact>
+    Public Sub ColumnHeaderClickHidesTheLegend()
+        Dim form As New Diagnostics()
+        form.Show()
+        ' Windows raises CellMouseClick with row index -1 for a column header; Mono's grid does not.
+        Dim key = GetType(DataGridView).GetField("CellMouseClickEvent", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
+        Dim events = CType(GetType(ComponentModel.Component).GetProperty("Events", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(form.DataGridView1), ComponentModel.EventHandlerList)
+        events(key).DynamicInvoke(form.DataGridView1, New DataGridViewCellMouseEventArgs(0, -1, 5, 5, New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)))
+        Assert.False(form.Label15_BTT.Visible)
+        form.Dispose()
+    End Sub
+
+    <Fact>
     Public Sub OptimizeDelaysFindsTheBestDelaysAndCanBeCancelled()
         FreshProgram()
+        ' The worker must leave the grid to the UI thread.
+        Control.CheckForIllegalCrossThreadCalls = True
         Using instrument As New InstrumentStandIn()
             Dim form = OpenOnInstrument(instrument)
             form.TextBox7.Text = "0"
@@ -167,6 +181,7 @@ Public Class DiagnosticsTests
             Assert.Contains("< MSRD 490", instrument.Lines())
             form.Close()
         End Using
+        Control.CheckForIllegalCrossThreadCalls = False
     End Sub
 
     <Fact>
