@@ -259,8 +259,8 @@ Module Module1
 
     Public Function GetMultiResponse(command As String, Optional arg1 As String = "", Optional arg2 As String = "") As String()
         Dim i As Integer
-        ' Holds MAXPOSSIBLEFILEHEADERROWS + 1 (101) lines. If an exception occurs, the partly
-        ' filled array is returned as it stands.
+        ' Holds MAXPOSSIBLEFILEHEADERROWS + 1 (101) lines. If an exception occurs, {"ERROR"} is
+        ' returned in its place.
         Dim response(0 To MAXPOSSIBLEFILEHEADERROWS) As String
 
 
@@ -296,12 +296,15 @@ Module Module1
             Next
             If (i > 0) Then
                 ' After Exit For, i points at the OK line, so trimming to i - 1 keeps only the
-                ' lines before it. If the first line is OK, the array is not trimmed and keeps all
-                ' its slots.
+                ' lines before it. If the first line is OK, the reply has no lines.
                 ReDim Preserve response(i - 1)
+            Else
+                response = New String() {}
             End If
 
         Catch
+            ' As in GetSingleResponse, "ERROR" means some step threw.
+            response = New String() {"ERROR"}
         End Try
         Return response
     End Function

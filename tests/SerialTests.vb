@@ -22,6 +22,8 @@ Public Class SerialTests
             Assert.Equal("100234", Module1.GetSingleResponse("SERN", "?"))
             Assert.Equal("ERROR", Module1.GetSingleResponse("SE"))
             Assert.Equal({"20417"}, Module1.GetMultiResponse("SCSN", "?"))
+            Assert.Empty(Module1.GetMultiResponse("SPST"))
+            Assert.Equal({"ERROR"}, Module1.GetMultiResponse("XXXX"))
             Module1.sim = False
             Assert.Equal(26, Module1.GetRecordHeaders())
             Assert.Equal("Qd_PF_Lim", Module1.dbf_field_name(19))
