@@ -51,8 +51,8 @@ Public Class Firmware_Update
         ' Remembered so the next Open Update File dialog starts in this folder.
         My.Computer.FileSystem.WriteAllText(app_data_files_location + "\firmware_files_location.txt", filedir, False)
         ' The package is unpacked with overwrite into app_data_files_location, where UpdateDisplay
-        ' and UpdateFirmware look for the .pdb and .hex files.
-        Shell("bin\unzip.exe -o " & Chr(34) & OpenFileDialog2_Firmware.FileName & Chr(34) & " -d " & Chr(34) & app_data_files_location & Chr(34))
+        ' and UpdateFirmware look for the .pdb and .hex files; unzip is waited for.
+        Shell("bin\unzip.exe -o " & Chr(34) & OpenFileDialog2_Firmware.FileName & Chr(34) & " -d " & Chr(34) & app_data_files_location & Chr(34), AppWinStyle.MinimizedFocus, True)
 
         If Not (GetSerialPortName() = "COM1" Or GetSerialPortName() = "COM2" Or GetSerialPortName() = "COM3" Or GetSerialPortName() = "COM4" Or GetSerialPortName() = "COM5" Or GetSerialPortName() = "COM6" Or GetSerialPortName() = "COM7" Or GetSerialPortName() = "COM8" Or GetSerialPortName() = "COM9") Then
             MsgBox("Com Port Number too high.  Must be 9 or less.")
@@ -126,7 +126,7 @@ Public Class Firmware_Update
 
             If input_string.Contains("ff") Or input_string.Contains("gg") Then Exit For
         Next
-        If n >= 10 Then
+        If n > 10 Then
             ShowInfoLine("Displace Code Update Error")
             Return False
         End If
@@ -215,13 +215,15 @@ Public Class Firmware_Update
                     Dim charbyte As Byte = _serialPort.ReadByte()
 
                     ' On 21 the extra reply byte is dropped and the same block is resent. The
-                    ' limit of 10 counts for the whole file, not for each block.
+                    ' limit of 10 counts for the whole file, not for each block; at the limit the
+                    ' update stops as failed.
                     If charbyte = 21 Then
                         Dim dummy As Byte = _serialPort.ReadByte()
 
                         nak_count += 1
                         If nak_count = 10 Then
-                            Exit For
+                            ShowInfoLine("Display Code Update Error")
+                            Return False
                         Else
                             i -= 1
                         End If

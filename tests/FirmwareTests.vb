@@ -118,6 +118,16 @@ Public Class FirmwareTests
                          instrument.Lines().Where(Function(l) l.StartsWith("file") OrElse l.StartsWith("display")))
             Assert.Contains("Finished Updating Display Code.", form.RichTextBox1.Text)
         End Using
+
+        ' Ten frames of one file rejected stop the update as failed.
+        Module1.closeserialport()
+        Using instrument As New InstrumentStandIn(ComPortLink(), garbledFrames:=10)
+            Assert.True(Module1.openserialport("COM3"))
+            Module1.GetSingleResponse("FIRM")
+            Dim form As New Firmware_Update()
+            Assert.False(form.UpdateDisplay("fw.pdb"))
+            Assert.EndsWith("Display Code Update Error" & vbLf, form.RichTextBox1.Text)
+        End Using
     End Sub
 
     <Fact>

@@ -87,9 +87,9 @@ Public Class InstrumentStandIn
     Public ReadOnly Output As New List(Of String)
     Private ReadOnly process As Process
 
-    Public Sub New(Optional link As String = Port, Optional folder As String = Nothing)
+    Public Sub New(Optional link As String = Port, Optional folder As String = Nothing, Optional garbledFrames As Integer = 0)
         Dim exe = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Instrument.exe")
-        process = New Process With {.StartInfo = New ProcessStartInfo("mono", """" & exe & """ " & link) With {
+        process = New Process With {.StartInfo = New ProcessStartInfo("mono", """" & exe & """ " & link & " " & garbledFrames) With {
             .UseShellExecute = False, .RedirectStandardOutput = True, .WorkingDirectory = If(folder, Module1.app_data_files_location)}}
         AddHandler process.OutputDataReceived, Sub(s, e)
                                                    If e.Data IsNot Nothing Then SyncLock Output : Output.Add(e.Data) : End SyncLock

@@ -2,7 +2,8 @@
 ' pseudo-terminal, links its slave side at the path given on its command line (/dev/ttyUSB0, or a
 ' name such as COM3 in the program's working folder), answers the program's serial commands from
 ' its own state and prints a line for each command it handles. Settings saved with SPST are kept
-' in instrument.settings in its working folder. Usage: mono Instrument.exe LINK
+' in instrument.settings in its working folder. Usage: mono Instrument.exe LINK [GARBLED], where
+' GARBLED is the number of display-code frames the line garbles, which the instrument rejects.
 Imports System.Globalization
 Imports System.Runtime.InteropServices
 
@@ -62,6 +63,7 @@ Module Instrument
     Private ReadOnly pending As New Queue(Of Byte)
     Private ReadOnly random As New Random()
     Private firmwareMode As Boolean = False
+    Private garbledFrames As Integer = 0
 
     Sub Main(args As String())
         master = posix_openpt(O_RDWR Or O_NOCTTY)
@@ -75,6 +77,7 @@ Module Instrument
         tcgetattr(slave, attributes)
         cfmakeraw(attributes)
         tcsetattr(slave, 0, attributes)
+        If args.Length > 1 Then garbledFrames = CInt(args(1))
         unlink(args(0))
         symlink(slavePath, args(0))
 
@@ -171,7 +174,11 @@ Module Instrument
             If b = 1 Then
                 Dim frame = ReadBytes(132)
                 Dim data = frame.Skip(2).Take(128).ToArray()
-                If frame(0) = (expected And 255) AndAlso frame(1) = 255 - frame(0) AndAlso frame(130) * 256 + frame(131) = Crc16(data) Then
+                If garbledFrames > 0 Then
+                    garbledFrames -= 1
+                    lastGood = False
+                    Send(21, 0)
+                ElseIf frame(0) = (expected And 255) AndAlso frame(1) = 255 - frame(0) AndAlso frame(130) * 256 + frame(131) = Crc16(data) Then
                     received.AddRange(data)
                     expected += 1
                     lastGood = True
