@@ -102,24 +102,26 @@ Module UpdateMicroChip
             ' Either device code is accepted. A failed ID read returns "0", which matches neither
             ' code and stops the update here.
             If device_code <> pic_boot_s.device_code And device_code <> pic_boot_s.device_code_alt Then
-                MsgBox("Unrecognized Device Code " & device_code) : Return False
+                MsgBox("Unrecognized Device Code " & device_code) : ClosePIC(pic_boot_s.port_handle) : Return False
             End If
             Firmware_Update.ShowInfoLine("Beginning MCU Update")
             pic_boot_s.reset_vector_address = ReadDeviceResetVector(pic_boot_s.port_handle)
             Firmware_Update.ShowInfoLine("Reset Vector Address=" & pic_boot_s.reset_vector_address)
             Firmware_Update.ShowInfoLine("Bootloader Version=" & ReadVersion(pic_boot_s.port_handle))
             ' The whole program range is erased before any block is written, so a failure while
-            ' writing leaves the rest of the range blank.
-            If EraseRangeDevMem(pic_boot_s) = False Then Return False
-            If WriteRangeDevMem(pic_boot_s, file_directory, filename) = False Then Return False
+            ' writing leaves the rest of the range blank. Each failure closes the port it opened.
+            If EraseRangeDevMem(pic_boot_s) = False Then ClosePIC(pic_boot_s.port_handle) : Return False
+            If WriteRangeDevMem(pic_boot_s, file_directory, filename) = False Then ClosePIC(pic_boot_s.port_handle) : Return False
             Firmware_Update.ShowInfoLine("Resetting the CPU")
             If GotoRunMode(pic_boot_s) = False Then
+                ClosePIC(pic_boot_s.port_handle)
                 Return False
             End If
             Firmware_Update.ShowInfoLine("Closing " & com_port_name)
             If ClosePIC(pic_boot_s.port_handle) < 1 Then Firmware_Update.ShowInfoLine("Error closing " & com_port_name)
         Catch ex As Exception
             MsgBox(ex.Message)
+            If pic_boot_s.port_handle > 0 Then ClosePIC(pic_boot_s.port_handle)
             Return False
         End Try
         Firmware_Update.ShowInfoLine("The MCU has successfully been updated.")
@@ -189,12 +191,14 @@ Module UpdateMicroChip
                     Firmware_Update.ShowInfoLine("Writing: 0x" & Hex(picV.BootAddr))
                     If WritePIC(pic_boot_s.port_handle, picV, outArray(0)) < 0 Then
                         Firmware_Update.ShowInfoLine("Write Error")
+                        objStreamReader.Close()
                         Return False
                     End If
                     ' Each block is verified straight after it is written, so a mismatch stops the
                     ' update before the next block.
                     If VerifyWrite(pic_boot_s, picV, outArray) = False Then
                         Firmware_Update.ShowInfoLine("Verify Error")
+                        objStreamReader.Close()
                         Return False
                     End If
                 End If
@@ -373,7 +377,7 @@ Module UpdateMicroChip
         Dim present_offset As Integer 'address offset input from the present line of the hex file
         'first verify that you can open the hex file and check that it has the correct format
         If ValidateHEXFile(FileDirectory & "\" & InHEXFile) = False Then
-            MsgBox("Invalid HEX File = " & CStr(ImportP24HEXFile)) : Return False
+            MsgBox("Invalid HEX File = " & InHEXFile) : Return False
         End If
         '--------------- Read the input hex file into a string array to break it into records ------------------------------
         Try 'write output files

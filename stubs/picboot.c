@@ -19,6 +19,7 @@ typedef struct {
 static const unsigned char device_id[4] = {0x26, 0x18, 0, 0};   /* 0x1826 = 6182 */
 static const unsigned char version[2] = {4, 1};                  /* minor, major */
 static unsigned char memory[MEMORY_BYTES];
+static int port_open;   /* a COM port has one holder at a time: a second OpenPIC fails until ClosePIC */
 
 static long byte_offset(int address, int bytes_per_address, int count)
 {
@@ -29,10 +30,18 @@ static long byte_offset(int address, int bytes_per_address, int count)
 int OpenPIC(const char *com_port, int bit_rate, int read_timeout)
 {
     (void)com_port; (void)bit_rate; (void)read_timeout;
+    if (port_open) return -1;
+    port_open = 1;
     return 1;
 }
 
-short ClosePIC(int handle) { (void)handle; return 1; }
+short ClosePIC(int handle)
+{
+    (void)handle;
+    if (!port_open) return 0;
+    port_open = 0;
+    return 1;
+}
 
 short SendPacket(int handle, unsigned char *packet, short count)
 {

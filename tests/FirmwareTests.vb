@@ -91,6 +91,10 @@ Public Class FirmwareTests
     Public Sub UpdateFirmwareWritesAndVerifiesEachBlock()
         Dim folder = FreshProgram()
         Dim message = Click("OK")
+        ' A block past the chip's memory fails to write, and the port is given back for the next try.
+        Assert.False(UpdateMicroChip.UpdateFirmware("COM3", folder, WriteHex(folder, Record(4, 0, 0, 6), Record(0, 0, Code(1)), Record(1, 0))))
+        Assert.Contains("Write Error", Stripemaster.My.MyProject.Forms.Firmware_Update.RichTextBox1.Text)
+        Stripemaster.My.MyProject.Forms.Firmware_Update.RichTextBox1.Clear()
         Dim updated = UpdateMicroChip.UpdateFirmware("COM3", folder, TwoBlockHex(folder))
         Assert.Null(message())
         Assert.True(updated)
