@@ -12,19 +12,16 @@ Public Class Com_Port_Dialog
             Call My.Computer.FileSystem.CreateDirectory(app_data_files_location)
         End If
 
-        ' The file is overwritten each time; with nothing ticked it is still recreated, left
-        ' empty.
-        Dim s As New IO.StreamWriter(app_data_files_location & "\serial_port.txt")
-
-
+        ' The file is overwritten only when a port is ticked; with nothing ticked the saved port
+        ' stays.
         If Com_Port_List.CheckedItems.Count > 0 Then
+            Dim s As New IO.StreamWriter(app_data_files_location & "\serial_port.txt")
             ' Only the first ticked port is saved.
             s.WriteLine(Com_Port_List.CheckedItems.Item(0))
+            s.Close()
         Else
             MsgBox("Invalid Com Port Selection")
         End If
-
-        s.Close()
 
         Me.Close()
     End Sub
@@ -58,7 +55,7 @@ Public Class Com_Port_Dialog
 
         success = False
 
-        If (Com_Port_List.Items.Count > 1) Then
+        If (Com_Port_List.Items.Count > 0) Then
             For i = 0 To Com_Port_List.Items.Count - 1
                 Com_Port_List.SetItemChecked(i, False)
             Next
