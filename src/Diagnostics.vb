@@ -10,7 +10,7 @@ Public Class Diagnostics
     ''' This is one row of the settings table: the instrument command, its text, the longest value
     ''' the grid keeps, and whether Set Value and Get Value may use it.
     ''' </summary>
-    Public Structure commandage
+    Public Structure diagnostics_command
         Public command As String
         Public description As String
         Public max_val_length As Integer
@@ -27,10 +27,10 @@ Public Class Diagnostics
     ''' There are 15 slots, 0 to 14, and only 0 to 11 are filled below. Slots 12 to 14 keep an empty
     ''' command, length 0 and both flags False.
     ''' </summary>
-    Private diagnostics_commands(14) As commandage
+    Private diagnostics_commands(14) As diagnostics_command
     Private readline As String
     Public rowselected As Integer
-    Public cancelage As Boolean
+    Public cancel_delay As Boolean
     Public Delegate Sub SetUITextHandler(ByVal UIObj As Object, ByVal UIString As String)
     Public SetUITextHandle As New SetUITextHandler(AddressOf SetUITextActual)
 
@@ -269,7 +269,7 @@ Public Class Diagnostics
         Dim retval As Integer
 
         Try
-            ' Date.Now is local time, so this is not a UTC epoch. delayage only subtracts two of
+            ' Date.Now is local time, so this is not a UTC epoch. delay_period only subtracts two of
             ' these values, so the offset cancels. The parse of the 1970 string follows the
             ' current culture.
             retval = DateTimeValue.Subtract(CDate("1.1.1970 00:00:00")).TotalSeconds
@@ -282,16 +282,16 @@ Public Class Diagnostics
 
 
     ' careful- this can be a dangerous look at this
-    Private Function delayage(ByVal period_time As Integer)
+    Private Function delay_period(ByVal period_time As Integer)
         If period_time > 0 Then
             ' Time here is in whole seconds and the test is strict. A period of 5 therefore waits
             ' until at least 6 seconds have passed since the stamp. The loop checks every 100 ms.
             Do Until period_time + delay_time < DateTimeToEpoch(Date.Now)
                 'create a false display warn countdown each seconds
                 SetUIText(Label11, (DateTimeToEpoch(Date.Now) - delay_time).ToString("F1")) 'increment second
-                ' cancelage is the only thing that cuts the wait short. BackgroundWorker
+                ' cancel_delay is the only thing that cuts the wait short. BackgroundWorker
                 ' cancellation is not seen inside this loop.
-                If cancelage Then Return (-1) 'accelerated exit if cancelled
+                If cancel_delay Then Return (-1) 'accelerated exit if cancelled
                 Thread.Sleep(100)
             Loop
         End If
@@ -600,7 +600,7 @@ Public Class Diagnostics
         ' fault. The size is fixed here, so editing Num to Avg mid-run does not resize it.
         Dim value_array(5, CInt(TextBox8.Text)) As Double 'array of 5 values, for check a multiple times
         Dim final_vals(5) As Double
-        Dim final_vals_success(5) As Double
+        Dim final_vals_std_dev(5) As Double
 
         Dim max_value_calc As Double
 
@@ -608,7 +608,7 @@ Public Class Diagnostics
 
         ' This is the read-only period in seconds between flashes.
         defaultdelay = TextBox7.Text
-        cancelage = False
+        cancel_delay = False
         Dim datagridrow As Integer = 0
 
         ' The normal end of the sweep and a cancel put standard_timeout back. The other Exit Subs
@@ -616,7 +616,7 @@ Public Class Diagnostics
         _serialPort.ReadTimeout = long_timeout ' change read error limit
         ' A period of 0 only stamps delay_time, so the first warm-up flash fires at once and later
         ' waits count from here.
-        delayage(0)
+        delay_period(0)
         SetUIText(Label10, "Warming Up Flash Tube")
 
         ' Warm-up flashes are fired and their readings thrown away.
@@ -632,7 +632,7 @@ Public Class Diagnostics
                 ' Each command is followed by exactly one ReadLine. An unread reply would be taken
                 ' as the answer to the next command.
                 readline = _serialPort.ReadLine().ToString
-                If delayage(defaultdelay) = -1 Then GoTo leave_loop
+                If delay_period(defaultdelay) = -1 Then GoTo leave_loop
             End If
         Next
 
@@ -719,7 +719,7 @@ Public Class Diagnostics
 
                     ' The period is counted from the previous stamp, so it spaces consecutive
                     ' flashes rather than adding a fixed sleep.
-                    If delayage(defaultdelay) = -1 Then GoTo leave_loop 'last Longest undisturbed wait after setting parameters
+                    If delay_period(defaultdelay) = -1 Then GoTo leave_loop 'last Longest undisturbed wait after setting parameters
 
 
                 Next
@@ -731,15 +731,15 @@ Public Class Diagnostics
                     final_vals(x) = final_vals(x) / CInt(TextBox8.Text)
                 Next
                 For x = 0 To 5
-                    final_vals_success(x) = 0
+                    final_vals_std_dev(x) = 0
                     For y = 0 To (CInt(TextBox8.Text) - 1)
-                        final_vals_success(x) = final_vals_success(x) + ((final_vals(x) - value_array(x, y)) ^ 2)
+                        final_vals_std_dev(x) = final_vals_std_dev(x) + ((final_vals(x) - value_array(x, y)) ^ 2)
                     Next
                     ' This is the sample deviation, dividing by n-1. Readings 10, 12 and 14 give
                     ' mean 12, squares 4+0+4=8, 8/2=4 and a deviation of 2. With Num to Avg of 1
                     ' this divides zero by zero and the deviation is NaN.
-                    final_vals_success(x) = final_vals_success(x) / (CInt(TextBox8.Text) - 1)
-                    final_vals_success(x) = final_vals_success(x) ^ (1 / 2)
+                    final_vals_std_dev(x) = final_vals_std_dev(x) / (CInt(TextBox8.Text) - 1)
+                    final_vals_std_dev(x) = final_vals_std_dev(x) ^ (1 / 2)
                 Next
                 ' shove in the average values into the table
                 AddDataGridRow(DataGridView2)
@@ -756,7 +756,7 @@ Public Class Diagnostics
                         ' fills 3 and 4, and field 5 fills 13 and 14. Column 15 is left for signal to
                         ' noise.
                         DataGridView2.Rows(datagridrow).Cells(2 * x + 3).Value = final_vals(x)
-                        DataGridView2.Rows(datagridrow).Cells(2 * x + 4).Value = final_vals_success(x)
+                        DataGridView2.Rows(datagridrow).Cells(2 * x + 4).Value = final_vals_std_dev(x)
                     Next
 
                     'signal to noise'
@@ -823,7 +823,7 @@ Public Class Diagnostics
         EnableObject(Button6)
         _serialPort.ReadTimeout = standard_timeout
 
-' This point is reached only when delayage returns -1. It skips re-enabling the buttons and
+' This point is reached only when delay_period returns -1. It skips re-enabling the buttons and
 ' restoring the timeout.
 leave_loop:
 

@@ -20,7 +20,7 @@ Module Module1
     Public asset_starting_row As Integer = 24
     Public standard_comment_starting_row As Integer = 32
     Public recordHeaderNames(MAXPOSSIBLERECORDHEADERCOLUMNS) As String
-    Public columntooltipage(MAXPOSSIBLERECORDHEADERCOLUMNS) As String
+    Public columntooltip(MAXPOSSIBLERECORDHEADERCOLUMNS) As String
     Public columnsorttype(MAXPOSSIBLERECORDHEADERCOLUMNS) As Type
     Public dbf_field_name(MAXPOSSIBLERECORDHEADERCOLUMNS) As String
     Public dbf_field_length(MAXPOSSIBLERECORDHEADERCOLUMNS) As Integer
@@ -330,132 +330,132 @@ Module Module1
             recordHeaderNames(i) = Rh_names(i)
             If (Rh_names(i).StartsWith("Record #")) Then
                 columnsorttype(i) = GetType(Integer)
-                columntooltipage(i) = "Record Number"
+                columntooltip(i) = "Record Number"
                 dbf_field_name(i) = "Meas_Num"
                 dbf_field_length(i) = 4
             ElseIf (Rh_names(i).StartsWith("Date")) Then
                 columnsorttype(i) = GetType(DateTime)
-                columntooltipage(i) = "Date & Time, expressed as MM/DD/YY HH:MM:SS"
+                columntooltip(i) = "Date & Time, expressed as MM/DD/YY HH:MM:SS"
                 dbf_field_name(i) = "DateTime"
                 dbf_field_length(i) = 25
             ElseIf (Rh_names(i).StartsWith("Latitude")) Then
                 columnsorttype(i) = GetType(String)
-                columntooltipage(i) = "Latitude"
+                columntooltip(i) = "Latitude"
                 dbf_field_name(i) = "Latitude"
                 dbf_field_length(i) = 11
             ElseIf (Rh_names(i).StartsWith("Longitude")) Then
                 columnsorttype(i) = GetType(String)
-                columntooltipage(i) = "Longitude"
+                columntooltip(i) = "Longitude"
                 dbf_field_name(i) = "Longitude"
                 dbf_field_length(i) = 11
             ElseIf (Rh_names(i).StartsWith("Accuracy")) Then
                 columnsorttype(i) = GetType(Double)
-                columntooltipage(i) = "Estimated Gps Accuracy Error in Meters"
+                columntooltip(i) = "Estimated Gps Accuracy Error in Meters"
                 dbf_field_name(i) = "Accuracy"
                 dbf_field_length(i) = 4
             ElseIf (Rh_names(i).StartsWith("Temp")) Then
                 columnsorttype(i) = GetType(String)
-                columntooltipage(i) = "Temperature"
+                columntooltip(i) = "Temperature"
                 dbf_field_name(i) = "Temp"
                 dbf_field_length(i) = 5
             ElseIf (Rh_names(i).StartsWith("RH")) Then
                 columnsorttype(i) = GetType(Double)
-                columntooltipage(i) = "Relative Humidity"
+                columntooltip(i) = "Relative Humidity"
                 dbf_field_name(i) = "RH"
                 dbf_field_length(i) = 2
             ElseIf (Rh_names(i).StartsWith("LOR-Side")) Then
                 columnsorttype(i) = GetType(String)
-                columntooltipage(i) = "Location on Road, Side"
+                columntooltip(i) = "Location on Road, Side"
                 dbf_field_name(i) = "LOR_Side"
                 dbf_field_length(i) = 5
             ElseIf (Rh_names(i).StartsWith("Lane")) Then
                 columnsorttype(i) = GetType(Integer)
-                columntooltipage(i) = "Lane Number"
+                columntooltip(i) = "Lane Number"
                 dbf_field_name(i) = "Lane_Num"
                 dbf_field_length(i) = 2
             ElseIf (Rh_names(i).StartsWith("LOR")) Then
                 columnsorttype(i) = GetType(String)
-                columntooltipage(i) = "Location on Road"
+                columntooltip(i) = "Location on Road"
                 dbf_field_name(i) = "LOR"
                 dbf_field_length(i) = 22
             ElseIf (Rh_names(i).StartsWith("Assets")) Then
                 columnsorttype(i) = GetType(String)
-                columntooltipage(i) = "Assets"
+                columntooltip(i) = "Assets"
                 dbf_field_name(i) = "Assets"
                 dbf_field_length(i) = 8
             ElseIf (Rh_names(i).StartsWith("Stripe Width")) Then
                 columnsorttype(i) = GetType(Double)
-                columntooltipage(i) = "Stripe Width"
+                columntooltip(i) = "Stripe Width"
                 dbf_field_name(i) = "Strp_Width"
                 dbf_field_length(i) = 4
             ElseIf (Rh_names(i).StartsWith("Retro Reading")) Then
                 columnsorttype(i) = GetType(Double)
-                columntooltipage(i) = "Retro Reading"
+                columntooltip(i) = "Retro Reading"
                 dbf_field_name(i) = "Retro_Rdn"
                 dbf_field_length(i) = 8
             ElseIf (Rh_names(i).StartsWith("Retro Std. Deviation")) Then
                 columnsorttype(i) = GetType(Double)
-                columntooltipage(i) = "Retro Measurement Standard Deviation"
+                columntooltip(i) = "Retro Measurement Standard Deviation"
                 dbf_field_name(i) = "Retro_Sdv"
                 dbf_field_length(i) = 8
             ElseIf (Rh_names(i).StartsWith("Retro Pass or Fail")) Then
                 columnsorttype(i) = GetType(String)
-                columntooltipage(i) = "Retro Pass or Fail"
+                columntooltip(i) = "Retro Pass or Fail"
                 dbf_field_name(i) = "Retro_PF"
                 dbf_field_length(i) = 4
             ElseIf (Rh_names(i).StartsWith("Retro Pass/Fail Limit Value")) Then
                 columnsorttype(i) = GetType(Double)
-                columntooltipage(i) = "Value Used to Determine if this Retro Reading Passes or Fails"
+                columntooltip(i) = "Value Used to Determine if this Retro Reading Passes or Fails"
                 dbf_field_name(i) = "Ret_PF_Lim"
                 dbf_field_length(i) = 8
             ElseIf (Rh_names(i).StartsWith("Qd Reading")) Then
                 columnsorttype(i) = GetType(Double)
-                columntooltipage(i) = "Qd Reading"
+                columntooltip(i) = "Qd Reading"
                 dbf_field_name(i) = "Qd_Rdn"
                 dbf_field_length(i) = 8
             ElseIf (Rh_names(i).StartsWith("Qd Std. Deviation")) Then
                 columnsorttype(i) = GetType(Double)
-                columntooltipage(i) = "Qd Measurement Standard Deviation"
+                columntooltip(i) = "Qd Measurement Standard Deviation"
                 dbf_field_name(i) = "Qd_Sdv"
                 dbf_field_length(i) = 8
             ElseIf (Rh_names(i).StartsWith("Qd Pass or Fail")) Then
                 columnsorttype(i) = GetType(String)
-                columntooltipage(i) = "Qd Pass or Fail"
+                columntooltip(i) = "Qd Pass or Fail"
                 dbf_field_name(i) = "Qd_PF"
                 dbf_field_length(i) = 4
             ElseIf (Rh_names(i).StartsWith("Qd Pass/Fail Limit Value")) Then
                 columnsorttype(i) = GetType(Double)
-                columntooltipage(i) = "Value Used to Determine if this Qd Reading Passes or Fails"
+                columntooltip(i) = "Value Used to Determine if this Qd Reading Passes or Fails"
                 dbf_field_name(i) = "Qd_PF_Lim"
                 dbf_field_length(i) = 8
             ElseIf (Rh_names(i).StartsWith("CIE1931 x")) Then
                 columnsorttype(i) = GetType(Double)
-                columntooltipage(i) = "CIE1931 x color coordiante"
+                columntooltip(i) = "CIE1931 x color coordiante"
                 dbf_field_name(i) = "CIE1931_x"
                 dbf_field_length(i) = 5
             ElseIf (Rh_names(i).StartsWith("CIE1931 y")) Then
                 columnsorttype(i) = GetType(Double)
-                columntooltipage(i) = "CIE1931 y color coordinate"
+                columntooltip(i) = "CIE1931 y color coordinate"
                 dbf_field_name(i) = "CIE1931_y"
                 dbf_field_length(i) = 5
             ElseIf (Rh_names(i).StartsWith("Color Pass or Fail")) Then
                 columnsorttype(i) = GetType(String)
-                columntooltipage(i) = "Color Pass or Fail"
+                columntooltip(i) = "Color Pass or Fail"
                 dbf_field_name(i) = "Clr_PF"
                 dbf_field_length(i) = 2
             ElseIf (Rh_names(i).StartsWith("Color Name")) Then
                 columnsorttype(i) = GetType(String)
-                columntooltipage(i) = "Color Matrix Used"
+                columntooltip(i) = "Color Matrix Used"
                 dbf_field_name(i) = "Clr_Matrix"
                 dbf_field_length(i) = 15
             ElseIf (Rh_names(i).StartsWith("Std Comments")) Then
                 columnsorttype(i) = GetType(String)
-                columntooltipage(i) = "Standard Comments"
+                columntooltip(i) = "Standard Comments"
                 dbf_field_name(i) = "Std_Coms"
                 dbf_field_length(i) = 8
             ElseIf (Rh_names(i).StartsWith("User Comment")) Then
                 columnsorttype(i) = GetType(String)
-                columntooltipage(i) = "User Comment"
+                columntooltip(i) = "User Comment"
                 dbf_field_name(i) = "User_Com"
                 dbf_field_length(i) = 22
             Else

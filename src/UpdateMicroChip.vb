@@ -382,11 +382,11 @@ Module UpdateMicroChip
         '--------------- Read the input hex file into a string array to break it into records ------------------------------
         Try 'write output files
             'Open the progmem ouput file for writing
-            Dim MyFSW10 As System.IO.StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(FileDirectory & "\" & OutProgFile, False, System.Text.Encoding.ASCII)
+            Dim progmemWriter As System.IO.StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(FileDirectory & "\" & OutProgFile, False, System.Text.Encoding.ASCII)
             'Open the eedata file after deleting the current file
-            Dim MyFSW2 As System.IO.StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(FileDirectory & "\" & "eedata", False, System.Text.Encoding.ASCII)
+            Dim eedataWriter As System.IO.StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(FileDirectory & "\" & "eedata", False, System.Text.Encoding.ASCII)
             'Open the config file after deleting the current file
-            Dim MyFSW3 As System.IO.StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(FileDirectory & "\" & "config", False, System.Text.Encoding.ASCII)
+            Dim configWriter As System.IO.StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(FileDirectory & "\" & "config", False, System.Text.Encoding.ASCII)
             inString = My.Computer.FileSystem.ReadAllText(FileDirectory & "\" & InHEXFile)
             'use that data to make the array (remove the last line break of the string)
             hexData = Split(Left$(inString, Len(inString) - 2), vbCrLf) 'array for data in the hex file
@@ -468,7 +468,7 @@ Module UpdateMicroChip
                                     present_offset = present_offset + 1
                                     j = j + 1
                                     If (((j Mod 16) = 0) And (j <> 0)) Then  'new line
-                                        MyFSW10.WriteLine(outDataBuf) 'write to progmem file
+                                        progmemWriter.WriteLine(outDataBuf) 'write to progmem file
                                     End If
                                 End While
                                 endPACK = True
@@ -536,7 +536,7 @@ Module UpdateMicroChip
                             inString = Mid(hData(i).data, (j * 2) + 1, 2)
                             j = j + 1
                         End While
-                        MyFSW2.WriteLine(outDataBuf) 'write to eedata file
+                        eedataWriter.WriteLine(outDataBuf) 'write to eedata file
                     '01 f0 xx xx - write out the configuration data
                     Case &H1F0
                         'build the Configuration data array to write to the configuration data file
@@ -548,7 +548,7 @@ Module UpdateMicroChip
                             inString = Mid(hData(i).data, (j * 2) + 1, 2)
                             j = j + 1
                         End While
-                        MyFSW3.WriteLine(outDataBuf) 'write to config file
+                        configWriter.WriteLine(outDataBuf) 'write to config file
                 End Select
                 'next end of loop
                 i = i + 1
@@ -569,14 +569,14 @@ Module UpdateMicroChip
                     present_offset = present_offset + 1
                     j = j + 1
                     If (((j Mod 16) = 0) And (j <> 0)) Then  'new line
-                        MyFSW10.WriteLine(outDataBuf) 'write to progmem file
+                        progmemWriter.WriteLine(outDataBuf) 'write to progmem file
                     End If
                 End While
             End If
             'Close the files
-            MyFSW10.Close()
-            MyFSW2.Close()
-            MyFSW3.Close()
+            progmemWriter.Close()
+            eedataWriter.Close()
+            configWriter.Close()
         Catch ex As Exception
             MsgBox("Error Reading Hex File") : Return False
         End Try

@@ -17,7 +17,7 @@ Public Class ModuleTests
         Assert.Equal(216, Module1.shapefile_record_length)
         Assert.Equal(GetType(Integer), Module1.columnsorttype(0))
         Assert.Equal(GetType(DateTime), Module1.columnsorttype(1))
-        Assert.Equal("Location on Road, Side", Module1.columntooltipage(9))
+        Assert.Equal("Location on Road, Side", Module1.columntooltip(9))
         Assert.Equal("LOR", Module1.dbf_field_name(7))
         Assert.Equal("Lane_Num", Module1.dbf_field_name(8))
         Assert.Equal("User_Com", Module1.dbf_field_name(25))
