@@ -8,7 +8,7 @@ Public Class Com_Port_Dialog
         Me.DialogResult = Windows.Forms.DialogResult.OK
 
 
-        If (CBool(My.Computer.FileSystem.DirectoryExists(app_data_files_location)) = False) Then
+        If (My.Computer.FileSystem.DirectoryExists(app_data_files_location) = False) Then
             Call My.Computer.FileSystem.CreateDirectory(app_data_files_location)
         End If
 
@@ -52,8 +52,6 @@ Public Class Com_Port_Dialog
         Dim port As String
 
         Dim success As Boolean = False
-
-        success = False
 
         If (Com_Port_List.Items.Count > 0) Then
             For i = 0 To Com_Port_List.Items.Count - 1

@@ -631,7 +631,7 @@ Public Class Diagnostics
                 _serialPort.WriteLine("DFIR")
                 ' Each command is followed by exactly one ReadLine. An unread reply would be taken
                 ' as the answer to the next command.
-                readline = _serialPort.ReadLine().ToString
+                readline = _serialPort.ReadLine()
                 If delay_period(defaultdelay) = -1 Then GoTo leave_loop
             End If
         Next
@@ -646,7 +646,7 @@ Public Class Diagnostics
         For cur_tx_delay = Tx_start To Tx_end Step Tx_increment 'start at 500, for 30 seconds, in 5 msec steps 
 
             _serialPort.WriteLine("MSTD " & cur_tx_delay.ToString)
-            readline = _serialPort.ReadLine().ToString
+            readline = _serialPort.ReadLine()
 
             If readline.Contains("OK") Then ' "OK" 
                 SetUIText(Label10, "Tx Delay = " & cur_tx_delay.ToString)
@@ -667,7 +667,7 @@ Public Class Diagnostics
             For cur_rx_delay = Rx_start To Rx_end Step Rx_increment
 
                 _serialPort.WriteLine("MSRD " & cur_rx_delay.ToString)
-                readline = _serialPort.ReadLine().ToString
+                readline = _serialPort.ReadLine()
                 If readline.Contains("OK") Then ' "MRD OK"  ' 
                     SetUIText(Label10, "Rx Delay = " & cur_rx_delay.ToString)
                 Else
@@ -692,7 +692,7 @@ Public Class Diagnostics
                         Exit Sub
                     Else
                         _serialPort.WriteLine("DFIR")
-                        readline = _serialPort.ReadLine().ToString
+                        readline = _serialPort.ReadLine()
                         SetUIText(Label10, (y + 1).ToString & ":" & readline)
                         Dim row_entrys() As String
                         row_entrys = Split(readline, ",")
@@ -791,7 +791,7 @@ Public Class Diagnostics
         ' here.
         cur_tx_delay = DataGridView2.Rows(max_value_row).Cells(1).Value
         _serialPort.WriteLine("MSTD " & cur_tx_delay.ToString)
-        readline = _serialPort.ReadLine().ToString
+        readline = _serialPort.ReadLine()
         If readline.Contains("OK") Then ' "OK" 
             SetUIText(Label10, "Tx Delay = " & cur_tx_delay.ToString)
         Else
@@ -800,7 +800,7 @@ Public Class Diagnostics
 
         cur_rx_delay = DataGridView2.Rows(max_value_row).Cells(2).Value
         _serialPort.WriteLine("MSRD " & cur_rx_delay.ToString)
-        readline = _serialPort.ReadLine().ToString
+        readline = _serialPort.ReadLine()
         If readline.Contains("OK") Then '  "OK"
             SetUIText(Label10, Label10.Text & ", Rx Delay = " & cur_rx_delay.ToString & " have been programmed.")
         Else
@@ -854,7 +854,7 @@ leave_loop:
 
         ' The reply is read so it is not taken as the answer to the next command.
         _serialPort.WriteLine("SPST")
-        readline = _serialPort.ReadLine().ToString
+        readline = _serialPort.ReadLine()
 
     End Sub
 

@@ -12,12 +12,12 @@ Public Class Firmware_Update
         Dim b, i, j As Integer
 
         For i = 0 To count - 1
-            b = (data(i))
+            b = data(i)
 
             crc = crc Xor (b << 8)
             For j = 0 To &H7
                 If ((crc And &H8000) <> 0) Then
-                    crc = ((crc << 1)) Xor &H1021
+                    crc = (crc << 1) Xor &H1021
                 Else
                     crc <<= 1
                 End If
@@ -218,7 +218,7 @@ Public Class Firmware_Update
                     ' limit of 10 counts for the whole file, not for each block; at the limit the
                     ' update stops as failed.
                     If charbyte = 21 Then
-                        Dim dummy As Byte = _serialPort.ReadByte()
+                        _serialPort.ReadByte()
 
                         nak_count += 1
                         If nak_count = 10 Then
@@ -239,7 +239,7 @@ Public Class Firmware_Update
                     f -= 1
                 End If
 
-                Dim dummy2 As Byte = _serialPort.ReadByte()
+                _serialPort.ReadByte()
                 ShowInfoLine("")
             Next f
 

@@ -507,7 +507,7 @@ Module Module1
 
         'First read all the available serial ports and update the dialog com_p0rt_list box to be all the available
         'serial ports.
-        Dim n As [String]
+        Dim n As String
         Dim SerialPorts As String()
 
         ' Get The Names of all the ports

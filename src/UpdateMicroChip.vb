@@ -39,9 +39,9 @@ Module UpdateMicroChip
         Dim user_reset_delay_address As Short 'delay in 100 us at address 0x102
     End Structure
     'constants
-    Private Const BOOT_COMMAND_READ_VERSION As Byte = 0&
-    Private Const BOOT_COMMAND_READ_FLASH As Byte = 1&
-    Private Const BOOT_COMMAND_WRITE_FLASH As Byte = 2&
+    Private Const BOOT_COMMAND_READ_VERSION As Byte = 0
+    Private Const BOOT_COMMAND_READ_FLASH As Byte = 1
+    Private Const BOOT_COMMAND_WRITE_FLASH As Byte = 2
     Private Const LOWER_WORD_MASK As Integer = 65535   '(0xffff)   'only use the lower 16bits in address
     Private Const FULL_ADDRESS_MASK As Integer = 33554431   '0x01ffffff
     Private Const UPPER_BYTE_MASK As Integer = 16711680  '0x00ff0000
@@ -282,7 +282,7 @@ Module UpdateMicroChip
         out_array(3) = 0                    'low byte of address
         out_array(4) = 0                   'high byte of address (only 3 bytes of hex address
         '(only lower 3 of 4 bytes are valid)
-        If SendGetPacket(port_handle, out_array(0), CShort(5), CShort(255), CShort(5)) < 0 Then
+        If SendGetPacket(port_handle, out_array(0), 5, 255, 5) < 0 Then
             Firmware_Update.ShowInfoLine("Reset Vector not read")
             Return "0"
         End If
@@ -305,15 +305,14 @@ Module UpdateMicroChip
         pic.BootAddr = UPPER_BYTE_MASK  '0x0FF0000 = location of ID bytes
         pic.BootCmd = BOOT_COMMAND_READ_FLASH
         pic.BytesPerBlock = 4 'bytes per block
-        Dim bytesPerAddr As Integer = 2 'bytes per word
-        pic.BytesPerAddr = bytesPerAddr
+        pic.BytesPerAddr = 2 'bytes per word
         pic.BootDatLen = nElements  'number of bytes to fetch
         pic.MaxRetrys = 2
         num = ReadPIC(port_handle, pic, inArray(0))
         If num > 0 Then
             ' The ID is assembled low byte first and returned in decimal, so device_code must be
             ' given in decimal form. Bytes 0x26 and 0x18 give 0x1826 = 6182.
-            Return CStr(((CInt(inArray(1))) * &H100 + CInt(inArray(0))))
+            Return CStr(CInt(inArray(1)) * &H100 + CInt(inArray(0)))
         Else
             Return "0"
         End If
@@ -647,7 +646,7 @@ Module UpdateMicroChip
         Return False
     End Function
     Sub QuickSortHex(ByVal hexArray() As HEXDATA, ByVal inLow As Long, ByVal inHi As Long)
-        Dim pivot As String
+        Dim pivot As Integer
         Dim tmpSwap As HEXDATA
         Dim tmpLow As Integer
         Dim tmpHi As Integer
